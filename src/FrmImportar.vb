@@ -747,12 +747,13 @@ Public Class FrmImportar
         myErros.Columns.Add("ID", GetType(String))
         myErros.Columns.Add("Obs", GetType(String))
     End Sub
-    Public Sub GravaMovimentos(ByVal sConta() As String, ByVal sCCusto() As String, ByVal sFluxo() As String, ByVal dVDebito() As Decimal, ByVal dVCredito() As Decimal, ByVal sData As String, ByVal sTpDoc As String, ByVal sNoDoc As String, ByVal NoReg As Int64, ByVal sDescr As String, ByVal dValor As Decimal)
+    Public Sub GravaMovimentos(ByVal sConta() As String, ByVal sCCusto() As String, ByVal sFluxo() As String, ByVal dVDebito() As Decimal, ByVal dVCredito() As Decimal, ByVal sData As String, ByVal sTpDoc As String, ByVal sNoDoc As String, ByRef NoReg As Int64, ByVal sDescr As String, ByVal dValor As Decimal)
         Dim i As Int64
         Dim iUp As Int64
 
         ' The register number written is one above the value passed in. The same number is used on
-        ' every line row and on the header of this document.
+        ' every line row and on the header of this document, and NoReg is ByRef, so Processar's
+        ' counter advances once per document.
         NoReg += 1
         iUp = UBound(sConta)
         For i = 1 To iUp

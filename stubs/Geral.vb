@@ -150,8 +150,18 @@ Namespace Geral
             Grelha.DataSource = dt
         End Sub
 
+        ' The form that opened the list is active again on return, as on Windows, so that the keys
+        ' its caller sends reach it.
         Public Function Lista_Mostra() As Record
+            Dim oChamador As Form = Form.ActiveForm
             ShowDialog()
+            If oChamador IsNot Nothing Then
+                oChamador.Activate()
+                Dim dLimite As Date = Now.AddSeconds(2)
+                Do While Form.ActiveForm IsNot oChamador AndAlso Now < dLimite
+                    Application.DoEvents()
+                Loop
+            End If
             Return oEscolhido
         End Function
 

@@ -44,6 +44,8 @@ Public Class Ecra
 
     Public ReadOnly Mensagens As New List(Of String)
     Private ReadOnly Responder As Action(Of Form)
+    Private oMostrado As Form
+    Private ReadOnly Atendidos As New HashSet(Of Form)
     Private WithEvents oRelogio As New Timer With {.Interval = 50}
 
     Public Sub New(Optional ByVal responder As Action(Of Form) = Nothing)
@@ -54,9 +56,9 @@ Public Class Ecra
     Private Sub oRelogio_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles oRelogio.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
             If f.GetType().Name = "MessageBoxForm" Then
-                Mensagens.Add(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
+                If Atendidos.Add(f) Then Mensagens.Add(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
                 f.Close()
-            ElseIf f.Modal AndAlso f.Visible AndAlso Responder IsNot Nothing Then
+            ElseIf f.Modal AndAlso f Is Form.ActiveForm AndAlso f IsNot oMostrado AndAlso Responder IsNot Nothing AndAlso Atendidos.Add(f) Then
                 Responder(f)
             End If
         Next
@@ -64,6 +66,48 @@ Public Class Ecra
 
     Public Sub Dispose() Implements IDisposable.Dispose
         oRelogio.Dispose()
+    End Sub
+
+    ''' <summary>Answers the file dialog with this file.</summary>
+    Public Shared Function Ficheiro(ByVal sFicheiro As String) As Action(Of Form)
+        Return Sub(f)
+                   f.Controls.OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = sFicheiro
+                   f.Controls.OfType(Of Button).First(Function(b) b.Text = "Open").PerformClick()
+               End Sub
+    End Function
+
+    ''' <summary>
+    ''' Shows f modally, as the program's own message loop runs it (Tab and Enter move the focus
+    ''' only there), and runs the steps one by one, each once the keys and dialogs of the one
+    ''' before have run and f is active again; then closes it. A step's exception, or f not active
+    ''' again within 20 seconds, is thrown here.
+    ''' </summary>
+    Public Sub Mostrar(ByVal f As Form, ParamArray passos() As Action)
+        Dim fila As New Queue(Of Action)(passos)
+        oMostrado = f
+        Dim oErro As Exception = Nothing
+        Dim dLimite As Date = Now.AddSeconds(20)
+        Using oPassos As New Timer With {.Interval = 250}
+            AddHandler oPassos.Tick, Sub()
+                                         oPassos.Stop()
+                                         Try
+                                             If Form.ActiveForm IsNot f AndAlso Now < dLimite Then
+                                             ElseIf fila.Count = 0 OrElse oErro IsNot Nothing OrElse Now >= dLimite Then
+                                                 If oErro Is Nothing AndAlso Now >= dLimite Then oErro = New TimeoutException("O ecrã não voltou a estar activo.")
+                                                 f.Close()
+                                             Else
+                                                 fila.Dequeue()()
+                                                 dLimite = Now.AddSeconds(20)
+                                             End If
+                                         Catch ex As Exception
+                                             oErro = ex
+                                         End Try
+                                         oPassos.Start()
+                                     End Sub
+            AddHandler f.Shown, Sub() oPassos.Start()
+            f.ShowDialog()
+        End Using
+        If oErro IsNot Nothing Then Throw New Exception(oErro.Message, oErro)
     End Sub
 End Class
 
