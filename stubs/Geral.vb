@@ -175,7 +175,7 @@ Namespace Geral
 
         Private Sub Escolher()
             If Grelha.CurrentRow IsNot Nothing Then
-                oEscolhido = New Record(Grelha.CurrentRow.DataBoundItem)
+                oEscolhido = New Record(Grelha.CurrentRow.Tag)
                 Close()
             End If
         End Sub

@@ -29,11 +29,11 @@ Namespace Syncfusion.Grouping
         DisableCounters = 1
     End Enum
 
-    ' One row of the grid, read through the row it is bound to.
+    ' One row of the grid, read through the row of the table it stands for.
     Public Class Record
-        Private ReadOnly oLinha As DataRowView
+        Private ReadOnly oLinha As DataRow
 
-        Friend Sub New(ByVal oLinha As DataRowView)
+        Friend Sub New(ByVal oLinha As DataRow)
             Me.oLinha = oLinha
         End Sub
 
@@ -168,24 +168,59 @@ Namespace Syncfusion.Windows.Forms.Grid.Grouping
             TableDescriptor = New GridTableDescriptor(Me)
         End Sub
 
+        ' The grid shows the table's rows unbound, each row's Tag holding its DataRow, and writes
+        ' the user's edits back to the table, a new row included (Mono's DataGridView loses the
+        ' first value typed into the new row of a bound table).
+        Public Shadows Property DataSource As Object
+            Get
+                Return oTabela
+            End Get
+            Set(ByVal value As Object)
+                oTabela = value
+                Rows.Clear()
+                Columns.Clear()
+                If oTabela Is Nothing Then Return
+                For Each oColuna As DataColumn In oTabela.Columns
+                    Columns.Add(New DataGridViewTextBoxColumn With {.Name = oColuna.ColumnName, .HeaderText = oColuna.ColumnName, .ValueType = oColuna.DataType})
+                Next
+                For Each oLinha As DataRow In oTabela.Rows
+                    Rows(Rows.Add(oLinha.ItemArray)).Tag = oLinha
+                Next
+                Pintar()
+            End Set
+        End Property
+        Private oTabela As DataTable
+
+        Protected Overrides Sub OnCellValueChanged(ByVal e As DataGridViewCellEventArgs)
+            MyBase.OnCellValueChanged(e)
+            If e.RowIndex < 0 OrElse Rows(e.RowIndex).IsNewRow OrElse Rows(e.RowIndex).Tag Is Nothing Then Return
+            Rows(e.RowIndex).Tag(e.ColumnIndex) = If(Rows(e.RowIndex).Cells(e.ColumnIndex).Value, DBNull.Value)
+        End Sub
+
+        ' The row of the table that a row of the grid stands for; a row the user added gets one.
+        Friend Function LinhaDaTabela(ByVal oLinha As DataGridViewRow) As DataRow
+            If oLinha.Tag Is Nothing Then
+                Dim oNova As DataRow = oTabela.NewRow()
+                For Each oCelula As DataGridViewCell In oLinha.Cells
+                    oNova(oCelula.ColumnIndex) = If(oCelula.Value, DBNull.Value)
+                Next
+                oTabela.Rows.Add(oNova)
+                oLinha.Tag = oNova
+            End If
+            Return oLinha.Tag
+        End Function
+
         ' Paints every row that a conditional format's expression selects with its colours.
         Friend Sub Pintar()
-            Dim dt As DataTable = TryCast(DataSource, DataTable)
-            If dt Is Nothing Then Return
+            If oTabela Is Nothing Then Return
             For Each oFormato As GridConditionalFormatDescriptor In TableDescriptor.ConditionalFormats
-                Dim marcadas As New HashSet(Of DataRow)(dt.Select(oFormato.Expression))
+                Dim marcadas As New HashSet(Of DataRow)(oTabela.Select(oFormato.Expression))
                 For Each oLinha As DataGridViewRow In Rows
-                    Dim drv As DataRowView = TryCast(oLinha.DataBoundItem, DataRowView)
-                    If drv IsNot Nothing AndAlso marcadas.Contains(drv.Row) Then
+                    If oLinha.Tag IsNot Nothing AndAlso marcadas.Contains(oLinha.Tag) Then
                         oLinha.DefaultCellStyle.ApplyStyle(oFormato.Appearance.AnyRecordFieldCell.Estilo)
                     End If
                 Next
             Next
-        End Sub
-
-        Protected Overrides Sub OnDataBindingComplete(ByVal e As DataGridViewBindingCompleteEventArgs)
-            MyBase.OnDataBindingComplete(e)
-            Pintar()
         End Sub
     End Class
 
@@ -199,14 +234,13 @@ Namespace Syncfusion.Windows.Forms.Grid.Grouping
         Public Property DefaultRecordRowHeight As Integer
         Public Property DefaultColumnHeaderRowHeight As Integer
 
-        ' The bound rows in the grid's order, the rows the user added included.
+        ' The table's rows in the grid's order, the rows the user added included.
         Public ReadOnly Property Records As List(Of Record)
             Get
                 oGrelha.EndEdit()
-                If oGrelha.DataSource IsNot Nothing Then oGrelha.BindingContext(oGrelha.DataSource).EndCurrentEdit()
                 Dim lista As New List(Of Record)
                 For Each oLinha As DataGridViewRow In oGrelha.Rows
-                    If Not oLinha.IsNewRow AndAlso TypeOf oLinha.DataBoundItem Is DataRowView Then lista.Add(New Record(oLinha.DataBoundItem))
+                    If Not oLinha.IsNewRow Then lista.Add(New Record(oGrelha.LinhaDaTabela(oLinha)))
                 Next
                 Return lista
             End Get

@@ -20,10 +20,14 @@ Public Module Base
             sPasta = Path.GetDirectoryName(sPasta.TrimEnd(Path.DirectorySeparatorChar))
         Loop
         oDados.ExecutaSql("DROP DATABASE calvitor_testes; CREATE DATABASE calvitor_testes; USE calvitor_testes; " & File.ReadAllText(Path.Combine(sPasta, "src", "schema.sql")))
+        mySession.ConnectionString = oDados.ConectionString
+        Executar(sqls)
+    End Sub
+
+    Public Sub Executar(ParamArray sqls() As String)
         For Each sSql As String In sqls
             oDados.ExecutaSql(sSql)
         Next
-        mySession.ConnectionString = oDados.ConectionString
     End Sub
 
     Public Function Ler(ByVal sSql As String) As DataTable
@@ -68,10 +72,11 @@ Public Class Ecra
         oRelogio.Dispose()
     End Sub
 
-    ''' <summary>Answers the file dialog with this file.</summary>
-    Public Shared Function Ficheiro(ByVal sFicheiro As String) As Action(Of Form)
+    ''' <summary>Answers the file dialogs with these files, one each.</summary>
+    Public Shared Function Ficheiro(ParamArray ficheiros() As String) As Action(Of Form)
+        Dim fila As New Queue(Of String)(ficheiros)
         Return Sub(f)
-                   f.Controls.OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = sFicheiro
+                   f.Controls.OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = fila.Dequeue()
                    f.Controls.OfType(Of Button).First(Function(b) b.Text = "Open").PerformClick()
                End Sub
     End Function
