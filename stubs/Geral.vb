@@ -1,11 +1,6 @@
 ' Stand-in for Geral, the maker's shared library (not to be had): only the members this program
 ' calls. AcessoDados runs the program's SQL Server statements on the MariaDB that stands in for
 ' its database (stubs/mariadb.sh), through the MySqlConnector package.
-Imports System.Globalization
-Imports System.Text.RegularExpressions
-Imports MySqlConnector
-Imports Syncfusion.Grouping
-Imports Syncfusion.Windows.Forms.Grid.Grouping
 
 Namespace Geral
 

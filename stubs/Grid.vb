@@ -3,8 +3,6 @@
 ' edit and delete rows, the column settings and the conditional formats work; the other settings
 ' (visual styles, optimisations, caption and filter-bar options, alignments) are kept as they are
 ' given.
-Imports Syncfusion.Grouping
-Imports Syncfusion.Windows.Forms.Grid
 
 Namespace Syncfusion.Windows.Forms
     Public Enum GridVisualStyles

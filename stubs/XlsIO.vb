@@ -1,8 +1,6 @@
 ' Stand-in for Syncfusion.XlsIO, a paid library (its packages need a paid licence key): only the
 ' members this program calls. It reads the sheets of an .xls or .xlsx through the ExcelDataReader
 ' package and exports the used range of one to a DataTable.
-Imports System.IO
-Imports ExcelDataReader
 
 Namespace Syncfusion.XlsIO
 

@@ -1,9 +1,3 @@
-Imports System.Globalization
-Imports System.IO
-Imports System.IO.Compression
-Imports System.Reflection
-Imports System.Security
-
 ' The forms share one screen and one database: the tests run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

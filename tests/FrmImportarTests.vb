@@ -1,5 +1,3 @@
-Imports System.Drawing
-
 Public Class FrmImportarTests
     ' A journal, document types, accounts, a cost centre, a cash-flow code with a parent, and an
     ' entry already posted (NReg 7, NInt 4 of the journal).
