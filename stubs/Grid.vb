@@ -233,16 +233,45 @@ Namespace Syncfusion.Windows.Forms.Grid.Grouping
         Public Property DefaultColumnHeaderRowHeight As Integer
 
         ' The table's rows in the grid's order, the rows the user added included.
-        Public ReadOnly Property Records As List(Of Record)
+        Public ReadOnly Property Records As GridRecordCollection
             Get
                 oGrelha.EndEdit()
-                Dim lista As New List(Of Record)
-                For Each oLinha As DataGridViewRow In oGrelha.Rows
-                    If Not oLinha.IsNewRow Then lista.Add(New Record(oGrelha.LinhaDaTabela(oLinha)))
-                Next
-                Return lista
+                Return New GridRecordCollection(oGrelha)
             End Get
         End Property
+    End Class
+
+    ' Each record is read from its row of the grid when it is asked for, the new row at the end
+    ' left out.
+    Public Class GridRecordCollection
+        Implements IEnumerable(Of Record)
+        Private ReadOnly oGrelha As GridGroupingControl
+
+        Friend Sub New(ByVal oGrelha As GridGroupingControl)
+            Me.oGrelha = oGrelha
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return oGrelha.Rows.Count - If(oGrelha.NewRowIndex >= 0, 1, 0)
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(ByVal iIndice As Integer) As Record
+            Get
+                Return New Record(oGrelha.LinhaDaTabela(oGrelha.Rows(iIndice)))
+            End Get
+        End Property
+
+        Public Iterator Function GetEnumerator() As IEnumerator(Of Record) Implements IEnumerable(Of Record).GetEnumerator
+            For iIndice As Integer = 0 To Count - 1
+                Yield Item(iIndice)
+            Next
+        End Function
+
+        Private Function GetEnumeratorSemTipo() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
     End Class
 
     Public Class GridTableOptions

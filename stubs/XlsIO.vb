@@ -61,16 +61,16 @@ Namespace Syncfusion.XlsIO
         Public ReadOnly Property UsedRange As New IRange
 
         Friend Sub New(ByVal linhas As List(Of Object()))
+            Dim iLinhas As Integer
             For iLinha As Integer = 0 To linhas.Count - 1
                 For iColuna As Integer = 0 To linhas(iLinha).Length - 1
                     If linhas(iLinha)(iColuna) IsNot Nothing AndAlso Not IsDBNull(linhas(iLinha)(iColuna)) Then
                         UsedRange.Colunas = Math.Max(UsedRange.Colunas, iColuna + 1)
-                        Do While UsedRange.Linhas.Count <= iLinha
-                            UsedRange.Linhas.Add(linhas(UsedRange.Linhas.Count))
-                        Loop
+                        iLinhas = iLinha + 1
                     End If
                 Next
             Next
+            UsedRange.Linhas.AddRange(linhas.Take(iLinhas))
         End Sub
 
         ' Columns of type Object hold the cells as read; an empty cell is DBNull. With ColumnNames
