@@ -285,8 +285,8 @@ Public Class FrmImportar_B
                         End If
                         ' The text is rearranged from character positions 1-4, 6-7 and 9-10,
                         ' turning yyyy-MM-dd into dd-MM-yyyy. This runs even when the date failed
-                        ' the checks above.
-                        rowNova.Item("Data") = Mid(row.Item(2), 9, 2) & "-" & Mid(row.Item(2), 6, 2) & "-" & Mid(row.Item(2), 1, 4)
+                        ' the checks above, and an empty cell gives "--".
+                        rowNova.Item("Data") = Mid(row.Item(2).ToString, 9, 2) & "-" & Mid(row.Item(2).ToString, 6, 2) & "-" & Mid(row.Item(2).ToString, 1, 4)
 
 
                         'No Doc
@@ -392,12 +392,12 @@ Public Class FrmImportar_B
 
                         ' The accounts are filled only for FA and AV. Any other type leaves them
                         ' empty, and its empty TpDoc is checked by LerDocumento above.
-                        If UCase(row.Item(1)) = "FA" Then
+                        If UCase(row.Item(1).ToString) = "FA" Then
                             rowNova.Item("ContaTerc") = sContasFT(1)
                             rowNova.Item("ContaCompras") = sContasFT(2)
                             rowNova.Item("IvaLiq") = sContasFT(3)
                             rowNova.Item("IvaDed") = sContasFT(4)
-                        ElseIf UCase(row.Item(1)) = "AV" Then
+                        ElseIf UCase(row.Item(1).ToString) = "AV" Then
                             rowNova.Item("ContaTerc") = sContasAV(1)
                             rowNova.Item("ContaCompras") = sContasAV(2)
                             rowNova.Item("IvaLiq") = sContasAV(3)
@@ -740,7 +740,7 @@ Public Class FrmImportar_B
                 sCCusto(3) = ""
                 sCCusto(4) = ""
 
-                If myRow.GetValue("Sigla") = "FA" Then
+                If UCase(myRow.GetValue("Sigla")) = "FA" Then
                     dVd(1) = 0
                     dVc(1) = myRow.GetValue("Valor")
                     dVd(2) = myRow.GetValue("Valor")
