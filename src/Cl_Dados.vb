@@ -9,9 +9,10 @@ Public Class Cl_Dados
 
     ''' <summary>
     ''' Invariant culture keeps "." as the decimal separator whatever the Windows regional settings,
-    ''' e.g. 12.5 is written as 12.5. Nothing gives 0; DBNull or non-numeric text throws.
+    ''' e.g. 12.5 is written as 12.5. Nothing gives 0, DBNull gives NULL; non-numeric text throws.
     ''' </summary>
     Private Function SqlNumero(ByVal valor As Object) As String
+        If IsDBNull(valor) Then Return "NULL"
         Return Convert.ToDecimal(valor, System.Globalization.CultureInfo.InvariantCulture).ToString(System.Globalization.CultureInfo.InvariantCulture)
     End Function
 

@@ -10,8 +10,8 @@ Public Class Cl_RecPag
     End Function
 
     Private Function NumeroSql(ByVal valor As Object) As String
-        ' Nothing and DBNull give an empty string instead of a number.
-        If valor Is Nothing OrElse IsDBNull(valor) Then Return String.Empty
+        ' Nothing and DBNull give NULL, so an empty optional column is stored empty.
+        If valor Is Nothing OrElse IsDBNull(valor) Then Return "NULL"
         ' Invariant culture keeps the decimal separator a point whatever the machine settings, so
         ' 12.5 is written as 12.5, not 12,5. A value that cannot be converted to Decimal throws
         ' here.

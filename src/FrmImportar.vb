@@ -51,6 +51,10 @@ Public Class FrmImportar
             MsgBox("Confira os campos de input!", vbCritical + vbOKOnly, "Importar CTB CALVITOR")
             Exit Sub
         End If
+        Dim eDiario As New System.ComponentModel.CancelEventArgs
+        bValidar = True
+        Tb_Diario_Validating(sender, eDiario)
+        If eDiario.Cancel Then Exit Sub
         EscolheFolder()
     End Sub
     Private Sub Bt_sair_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Bt_sair.Click
@@ -115,17 +119,22 @@ Public Class FrmImportar
 
         Dim excelEngine As New Syncfusion.XlsIO.ExcelEngine
         Dim application As Syncfusion.XlsIO.IApplication = excelEngine.Excel
-        Dim workbook As Syncfusion.XlsIO.IWorkbook = application.Workbooks.Open(sFile)
+        Dim workbook As Syncfusion.XlsIO.IWorkbook = Nothing
         Dim worksheet As Syncfusion.XlsIO.IWorksheet
-        ' Only the first worksheet is read, and its first row gives the column names. Later code
-        ' reads columns by position (0 date, 1 TpDoc, 2 NoDoc, 3 Conta, 4 debit, 5 credit, 6
-        ' CCusto, 7 Fluxo, 8 Descr), so the sheet's column order matters.
-        worksheet = workbook.Worksheets(0)
-        dtExcel = worksheet.ExportDataTable(worksheet.UsedRange, Syncfusion.XlsIO.ExcelExportDataTableOptions.ColumnNames)
-        workbook.Close()
-        ' The workbook is never saved, so disposing must not raise a not-saved error.
-        excelEngine.ThrowNotSavedOnDestroy = False
-        excelEngine.Dispose()
+        Try
+            workbook = application.Workbooks.Open(sFile)
+            ' Only the first worksheet is read, and its first row gives the column names. Later
+            ' code reads columns by position (0 date, 1 TpDoc, 2 NoDoc, 3 Conta, 4 debit, 5 credit,
+            ' 6 CCusto, 7 Fluxo, 8 Descr), so the sheet's column order matters.
+            worksheet = workbook.Worksheets(0)
+            dtExcel = worksheet.ExportDataTable(worksheet.UsedRange, Syncfusion.XlsIO.ExcelExportDataTableOptions.ColumnNames)
+        Finally
+            ' The workbook and the engine are released even when the file cannot be read.
+            If workbook IsNot Nothing Then workbook.Close()
+            ' The workbook is never saved, so disposing must not raise a not-saved error.
+            excelEngine.ThrowNotSavedOnDestroy = False
+            excelEngine.Dispose()
+        End Try
 
     End Sub
     Private Sub Bt_Diario_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Bt_Diario.Click
@@ -158,7 +167,8 @@ Public Class FrmImportar
         Dim aArray As List(Of String)
 
         ' Checks run only when the field is left by Enter or after a pick from the list. Leaving
-        ' by mouse skips them, and sTipoLan then keeps its previous value.
+        ' by mouse skips them here, and the file and Gerar buttons run them before they use the
+        ' journal.
         If bValidar Then
             If Trim(Tb_Diario.Text) > "" Then
                 oValidacoes = New Cl_Validacoes
@@ -599,7 +609,12 @@ Public Class FrmImportar
     Private Sub BtGerar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtGerar.Click
         Dim bz As Boolean = True
         Dim oDt As DataTable
+        Dim sErros As String = String.Empty
 
+        Dim eDiario As New System.ComponentModel.CancelEventArgs
+        bValidar = True
+        Tb_Diario_Validating(sender, eDiario)
+        If eDiario.Cancel Then Exit Sub
         ' The numbering mode is read before posting because GravaDiarioAcumulado relies on
         ' iTipoNumero.
         oDt = oRecPag.LerTipoNumero
@@ -609,6 +624,11 @@ Public Class FrmImportar
             iTipoNumero = 0
         End If
         Processar()
+        ' The documents that Processar did not post are shown before the form clears.
+        For Each dr As DataRow In myErros.Rows
+            sErros &= dr("ID") & " - " & dr("Obs") & vbCrLf
+        Next
+        If sErros > "" Then MsgBox(sErros, vbCritical + vbOKOnly, "Importar CTB CALVITOR")
         If bz Then
             ' After posting, the form is cleared, so the grid and file have to be loaded again for
             ' a new import.
@@ -670,7 +690,7 @@ Public Class FrmImportar
                     If dSCredito <> dSDebito Then
                         Dim dr As DataRow
                         dr = myErros.NewRow()
-                        dr("ID") = Rec.GetValue("NoDoc").ToString
+                        dr("ID") = myNoDoc
                         dr("Obs") = "Documento não Balanceado"
                         myErros.Rows.Add(dr)
                     Else
@@ -730,14 +750,14 @@ Public Class FrmImportar
             End If
         Next
         ' The last document has no following NoDoc change to trigger it, so it is checked and
-        ' posted here after the loop.
+        ' posted here after the loop, when the grid held one.
         If dSCredito <> dSDebito Then
             Dim dr As DataRow
             dr = myErros.NewRow()
             dr("ID") = Rec.GetValue("NoDoc").ToString
             dr("Obs") = "Documento não Balanceado"
             myErros.Rows.Add(dr)
-        Else
+        ElseIf sNoDoc1 <> "&&$$88" Then
             GravaMovimentos(sConta, sCCusto, sFluxo, dVDebito, dVCredito, myData, myTpDoc, myNoDoc, NoReg, sDescr, dSDebito)
         End If
 
@@ -793,9 +813,10 @@ Public Class FrmImportar
         ' cut, not rejected.
         dr("NDoc") = Mid(sNoDoc, 1, 20)
         dr("DatD") = sData
-        ' A line whose debit is not above zero is posted as a credit. A line carrying both amounts
-        ' keeps only its debit, and a line with both at zero becomes a zero credit.
-        If dVd > 0 Then
+        ' A line whose debit is zero is posted as a credit, and a negative debit stays a debit. A
+        ' line carrying both amounts keeps only its debit, and a line with both at zero becomes a
+        ' zero credit.
+        If dVd <> 0 Then
             dr("D_C") = "D"
             dr("ValM") = dVd
             dr("Val") = dVd
@@ -849,7 +870,7 @@ Public Class FrmImportar
         dr("ValIvaNDed") = 0
         dr("TemIvaNDedInc") = 0
 
-        If dVd > 0 Then
+        If dVd <> 0 Then
             dr("ValM_D") = dVd
             dr("ValM_C") = 0
         Else
@@ -944,7 +965,7 @@ Public Class FrmImportar
         Dim dVal As Decimal
         Dim sT As String
 
-        If dVd > 0 Then
+        If dVd <> 0 Then
             dVal = dVd
             sT = "D"
         Else
@@ -985,7 +1006,7 @@ Public Class FrmImportar
         Dim sC1 As String
         Dim sC2 As String
 
-        If dVd > 0 Then
+        If dVd <> 0 Then
             dVal = dVd
             sT = "Deb"
         Else
@@ -1036,7 +1057,7 @@ Public Class FrmImportar
 
         ' Debits are written as E and all other lines as S, mirroring the Deb/Cre choice in the
         ' general movement.
-        If dVd > 0 Then
+        If dVd <> 0 Then
             dVal = dVd
             sT = "E"
         Else
@@ -1066,7 +1087,7 @@ Public Class FrmImportar
         Dim sC1 As String
         Dim sMae As String
 
-        If dVd > 0 Then
+        If dVd <> 0 Then
             dVal = dVd
             sT = "Ent"
         Else

@@ -140,22 +140,26 @@ Public Class FrmImportar_B
         'Inicializa EngineExcel
         Dim excelEngine As ExcelEngine = New ExcelEngine
 
-        'Carrega o Excel com o nome do sFile
-        Dim excelWB As IWorkbook = excelEngine.Excel.Workbooks.Open(sFile)
+        Dim excelWB As IWorkbook = Nothing
+        Try
+            'Carrega o Excel com o nome do sFile
+            excelWB = excelEngine.Excel.Workbooks.Open(sFile)
 
-        'Primeira WorkSheet
-        Dim excelWS As IWorksheet = excelWB.Worksheets(0)
+            'Primeira WorkSheet
+            Dim excelWS As IWorksheet = excelWB.Worksheets(0)
 
-        'Traz a info da WorkSheet para um Datatable
-        dtExcel = excelWS.ExportDataTable(excelWS.UsedRange, ExcelExportDataTableOptions.ColumnNames)
+            'Traz a info da WorkSheet para um Datatable
+            dtExcel = excelWS.ExportDataTable(excelWS.UsedRange, ExcelExportDataTableOptions.ColumnNames)
+        Finally
+            ' The workbook and the engine are released even when the file cannot be read.
+            ''Fecha o Excel
+            If excelWB IsNot Nothing Then excelWB.Close()
 
-        ''Fecha o Excel
-        excelWB.Close()
-
-        ' This stops the engine from throwing when it is disposed with a workbook that was never
-        ' saved.
-        excelEngine.ThrowNotSavedOnDestroy = False
-        excelEngine.Dispose()
+            ' This stops the engine from throwing when it is disposed with a workbook that was
+            ' never saved.
+            excelEngine.ThrowNotSavedOnDestroy = False
+            excelEngine.Dispose()
+        End Try
     End Sub
     Public Sub CarregaGrelha()
         Grid.Visible = True
@@ -822,9 +826,9 @@ Public Class FrmImportar_B
         rwMov.Item("NDoc") = Mid(sNoDoc, 1, 20)
         rwMov.Item("DatD") = sData
 
-        ' Only a positive debit makes the line a debit. A line where both values are zero is
-        ' written as a credit of 0.
-        If dVd > 0 Then
+        ' Any debit other than zero, a negative one included, makes the line a debit. A line where
+        ' both values are zero is written as a credit of 0.
+        If dVd <> 0 Then
             rwMov.Item("D_C") = "D"
             rwMov.Item("ValM") = dVd
             rwMov.Item("Val") = dVd
@@ -882,7 +886,7 @@ Public Class FrmImportar_B
         rwMov.Item("ValIvaNDed") = 0
         rwMov.Item("TemIvaNDedInc") = 0
 
-        If dVd > 0 Then
+        If dVd <> 0 Then
             rwMov.Item("ValM_D") = dVd
             rwMov.Item("ValM_C") = 0
         Else
@@ -915,7 +919,7 @@ Public Class FrmImportar_B
         Dim dValor As Decimal
         Dim sMovimento As String
 
-        If dVd > 0 Then
+        If dVd <> 0 Then
             dValor = dVd
             sMovimento = "D"
         Else
@@ -956,7 +960,7 @@ Public Class FrmImportar_B
         Dim sCampoMes As String
         Dim ii As Short
 
-        If dVd > 0 Then
+        If dVd <> 0 Then
             dValor = dVd
             sMovimento = "Deb"
         Else

@@ -18,6 +18,7 @@ Public Class DadosTests
         Dim dt As DataTable = oDados.LerRegistoeFatura(-1)
         dt.Rows.Add(Fatura(dt, 12, "501234567", "Quinta d'Ouro", 100.5D))
         dt.Rows.Add(Fatura(dt, 7, "509876543", "Outro", 10D))
+        dt.Rows(1)("IDRsMov") = DBNull.Value
         Assert.True(oDados.GravaEFatura(dt))
 
         Dim dr As DataRow = oDados.LerRegistoeFatura(12).Rows(0)

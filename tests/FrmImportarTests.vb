@@ -26,10 +26,12 @@ Public Class FrmImportarTests
         Dim sLivro As String = Livro.Gravar(Cabecalho,
             {"05-03-2026", 1, "D1", "311", 100, Nothing, "CC1", Nothing, "Compra"},
             {"05-03-2026", 1, "D1", "221", Nothing, 100, Nothing, Nothing, "Compra"},
+            {"07-03-2026", 1, "D3", "311", 10, Nothing, Nothing, Nothing, "Desequilibrado"},
+            {"07-03-2026", 1, "D3", "221", Nothing, 9, Nothing, Nothing, "Desequilibrado"},
             {"06-03-2026", 3, "D2", "111", 50.5, Nothing, Nothing, "F1", "Recebimento"},
             {"06-03-2026", 3, "D2", "211", Nothing, 50.5, Nothing, Nothing, "Recebimento"},
-            {"07-03-2026", 1, "D3", "311", 10, Nothing, Nothing, Nothing, "Desequilibrado"},
-            {"07-03-2026", 1, "D3", "221", Nothing, 9, Nothing, Nothing, "Desequilibrado"})
+            {"08-03-2026", 1, "D4", "311", -5, Nothing, Nothing, Nothing, "Estorno"},
+            {"08-03-2026", 1, "D4", "221", Nothing, -5, Nothing, Nothing, "Estorno"})
         Using oEcra As New Ecra(Ecra.Ficheiro(sLivro)), f As New FrmImportar
             oEcra.Mostrar(f, Diario(f, "1"), Sub() f.Bt_Folder.PerformClick(),
                           Sub()
@@ -40,19 +42,24 @@ Public Class FrmImportarTests
                               Assert.Equal("", f.Tb_Diario.Text)
                               Assert.False(f.Grid.Visible)
                           End Sub)
-            Assert.Empty(oEcra.Mensagens)
+            Assert.Equal({"D3 - Documento não Balanceado" & vbCrLf}, oEcra.Mensagens)
         End Using
 
         Dim dt As DataTable = Base.Ler("SELECT NReg, NInt, NMes, TLan, Descr, Cntb_D, TDoc1, NDoc1 FROM RsMov WHERE NReg > 7 ORDER BY NReg")
-        Assert.Equal({"8 5 3 N Compra 100,00 1 D1", "9 6 3 N Recebimento 50,50 3 D2"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)))
+        Assert.Equal({"8 5 3 N Compra 100,00 1 D1", "9 6 3 N Recebimento 50,50 3 D2", "10 7 3 N Estorno -5,00 1 D4"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)))
         dt = Base.Ler("SELECT NReg, NLin, CConta, D_C, ValM, TemCC, NDoc FROM LnMov ORDER BY NReg, NLin")
-        Assert.Equal({"8 1 311 D 100,00 True D1", "8 2 221 C 100,00 False D1", "9 1 111 D 50,50 False D2", "9 2 211 C 50,50 False D2"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)))
-        Assert.Equal("111 50.50 0.00; 211 0.00 50.50; 221 0.00 100.00; 311 100.00 0.00", Base.Valor("SELECT GROUP_CONCAT(CConta, ' ', Deb3, ' ', Cre3 ORDER BY CConta SEPARATOR '; ') FROM Conta"))
+        Assert.Equal({"8 1 311 D 100,00 True D1", "8 2 221 C 100,00 False D1", "9 1 111 D 50,50 False D2", "9 2 211 C 50,50 False D2", "10 1 311 D -5,00 False D4", "10 2 221 C -5,00 False D4"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)))
+        Assert.Equal("111 50.50 0.00; 211 0.00 50.50; 221 0.00 95.00; 311 95.00 0.00", Base.Valor("SELECT GROUP_CONCAT(CConta, ' ', Deb3, ' ', Cre3 ORDER BY CConta SEPARATOR '; ') FROM Conta"))
         Assert.Equal("8 1 311 CC1 D 100.00", Base.Valor("SELECT CONCAT_WS(' ', NReg, NLin, CConta, CCeCu1, D_C, ValM) FROM CCMov"))
         Assert.Equal(100D, CDec(Base.Valor("SELECT Deb3 FROM LnCen WHERE CCeCu = 'CC1' AND CConta = '311'")))
         Assert.Equal(100D, CDec(Base.Valor("SELECT Deb3 FROM CenCu WHERE CCeCu = 'CC1'")))
         Assert.Equal("9 1 F1 E 50.50", Base.Valor("SELECT CONCAT_WS(' ', NReg, NLin, CCaixa, E_S, ValM) FROM CxMov"))
         Assert.Equal("F 50.50; F1 50.50", Base.Valor("SELECT GROUP_CONCAT(CCaixa, ' ', Ent3 ORDER BY CCaixa SEPARATOR '; ') FROM Caixa"))
+
+        ' A row with an optional type left empty is written, with NULL there.
+        dt = New Cl_RecPag().LerMovimentoCC(-1)
+        dt.Rows.Add(11, 1, 1, 3, "G", "311", 1, "CC1", DBNull.Value, "", DBNull.Value, "", DBNull.Value, "", 5, "e", 5, "D", 100)
+        Assert.True(New Cl_RecPag().GravaMovimentoCC(dt))
     End Sub
 
     <Fact>
@@ -80,9 +87,15 @@ Public Class FrmImportarTests
     <Fact>
     Public Sub OLivroPedeODiarioEConteudo()
         Base.Preparar(Dados)
-        Using oEcra As New Ecra(Ecra.Ficheiro(Livro.Gravar(Cabecalho))), f As New FrmImportar
-            oEcra.Mostrar(f, Sub() f.Bt_Folder.PerformClick(), Diario(f, "1"), Sub() f.Bt_Folder.PerformClick())
-            Assert.Equal({"Confira os campos de input!", "Excel sem conteúdo!"}, oEcra.Mensagens)
+        Dim sLivro As String = Livro.Gravar(Cabecalho)
+        Using oEcra As New Ecra(Ecra.Ficheiro(sLivro, sLivro)), f As New FrmImportar
+            ' A code typed and not left with Enter is checked when the file is asked for.
+            oEcra.Mostrar(f, Sub() f.Bt_Folder.PerformClick(),
+                          Sub()
+                              f.Tb_Diario.Text = "9"
+                              f.Bt_Folder.PerformClick()
+                          End Sub, Diario(f, "1"), Sub() f.Bt_Folder.PerformClick())
+            Assert.Equal({"Confira os campos de input!", "O Diário indicado não existe!", "Excel sem conteúdo!"}, oEcra.Mensagens)
             Assert.Equal("", f.Tb_Diario.Text)
         End Using
     End Sub

@@ -39,7 +39,8 @@ Public Class FrmImportar_BTests
     <Fact>
     Public Sub GerarLancaCadaFaturaENotaDeCreditoEmQuatroLinhas()
         Preparar(Parametros)
-        Dim sLivro As String = Livro.Gravar(Cabecalho, Documento("F1", "FA", "2026-03-05", "A1", 100), Documento("N1", "AV", "2026-03-06", "A1", 50, "F1"), Documento("F4", "fa", "2026-03-07", Nothing, 10))
+        Dim sLivro As String = Livro.Gravar(Cabecalho, Documento("F1", "FA", "2026-03-05", "A1", 100), Documento("N1", "AV", "2026-03-06", "A1", 50, "F1"), Documento("F4", "fa", "2026-03-07", Nothing, 10),
+                                                Documento("F5", "FA", "2026-03-08", "A1", -10))
         Dim sDiario As String = ""
         Using oEcra As New Ecra(Ecra.Ficheiro(sLivro)), f As New FrmImportar_B
             oEcra.Mostrar(f, Sub()
@@ -49,14 +50,16 @@ Public Class FrmImportar_BTests
             Assert.Empty(oEcra.Mensagens)
         End Using
         Assert.Equal("1 Diário de Compras", sDiario)
-        Assert.Equal({"1 1 C FA/F1 de 05-03-2026 123,00 123,00 1 F1", "2 2 C AV/N1 de 06-03-2026 (Referente à FA F1 61,50 61,50 2 N1", "3 3 C fa/F4 de 07-03-2026 12,30 12,30 1 F4"},
+        Assert.Equal({"1 1 C FA/F1 de 05-03-2026 123,00 123,00 1 F1", "2 2 C AV/N1 de 06-03-2026 (Referente à FA F1 61,50 61,50 2 N1", "3 3 C fa/F4 de 07-03-2026 12,30 12,30 1 F4",
+                      "4 4 C FA/F5 de 08-03-2026 -12,30 -12,30 1 F5"},
                      Linhas("SELECT NReg, NInt, TLan, Descr, Cntb_D, Cntb_C, TDoc1, NDoc1 FROM RsMov ORDER BY NReg"))
         Assert.Equal({"1 1 221 C 100,00 False 1 F1", "1 2 311 D 100,00 True 1 F1", "1 3 2432 C 23,00 False 1 F1", "1 4 2431 D 23,00 False 1 F1",
                       "2 1 221 D 50,00 False 2 N1", "2 2 311 C 50,00 True 2 N1", "2 3 2432 D 11,50 False 2 N1", "2 4 2431 C 11,50 False 2 N1",
-                      "3 1 221 C 10,00 False 1 F4", "3 2 311 D 10,00 False 1 F4", "3 3 2432 C 2,30 False 1 F4", "3 4 2431 D 2,30 False 1 F4"},
+                      "3 1 221 C 10,00 False 1 F4", "3 2 311 D 10,00 False 1 F4", "3 3 2432 C 2,30 False 1 F4", "3 4 2431 D 2,30 False 1 F4",
+                      "4 1 221 C -10,00 False 1 F5", "4 2 311 D -10,00 True 1 F5", "4 3 2432 C -2,30 False 1 F5", "4 4 2431 D -2,30 False 1 F5"},
                      Linhas("SELECT NReg, NLin, CConta, D_C, ValM, TemCC, TDoc, NDoc FROM LnMov ORDER BY NReg, NLin"))
-        Assert.Equal({"1 2 311 CC1 D 100,00", "2 2 311 CC1 C 50,00"}, Linhas("SELECT NReg, NLin, CConta, CCeCu1, D_C, ValM FROM CCMov ORDER BY NReg"))
-        Assert.Equal({"CC1 311 100,00 50,00"}, Linhas("SELECT CCeCu, CConta, Deb3, Cre3 FROM LnCen"))
+        Assert.Equal({"1 2 311 CC1 D 100,00", "2 2 311 CC1 C 50,00", "4 2 311 CC1 D -10,00"}, Linhas("SELECT NReg, NLin, CConta, CCeCu1, D_C, ValM FROM CCMov ORDER BY NReg"))
+        Assert.Equal({"CC1 311 90,00 50,00"}, Linhas("SELECT CCeCu, CConta, Deb3, Cre3 FROM LnCen"))
     End Sub
 
     <Fact>
