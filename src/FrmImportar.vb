@@ -109,7 +109,7 @@ Public Class FrmImportar
         arquivo.CheckPathExists = True
         arquivo.FileName = ""
         If arquivo.ShowDialog = DialogResult.OK Then
-            Return CStr(arquivo.FileName)
+            Return arquivo.FileName
         Else
             Return Nothing
         End If
@@ -145,7 +145,7 @@ Public Class FrmImportar
 
         ' An empty result means nothing was picked, and focus simply returns to the field.
         If sAux > "" Then
-            Tb_Diario.Text = sAux.ToString
+            Tb_Diario.Text = sAux
             Tb_Diario.Select()
             bValidar = True
             SendKeys.Send("{TAB}")
@@ -266,7 +266,7 @@ Public Class FrmImportar
             .TableDescriptor.Columns("Data").Width = 80
             .TableDescriptor.Columns("Data").HeaderText = "Data"
             .TableDescriptor.Columns("Data").Appearance.AnyRecordFieldCell.Format = "dd-MM-yyyy"
-            .TableDescriptor.Columns("Data").Appearance.AnyRecordFieldCell.HorizontalAlignment = 0
+            .TableDescriptor.Columns("Data").Appearance.AnyRecordFieldCell.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Left
             .TableDescriptor.Columns("Data").Appearance.AnyRecordFieldCell.VerticalAlignment = Syncfusion.Windows.Forms.Grid.GridVerticalAlignment.Middle
             .TableDescriptor.Columns("Data").Appearance.AnyRecordFieldCell.ShowButtons = Syncfusion.Windows.Forms.Grid.GridShowButtons.Hide
             .TableDescriptor.Columns("Data").ReadOnly = True
@@ -276,7 +276,7 @@ Public Class FrmImportar
             '''''''''''''''''''''''''''''''''''''''''
             .TableDescriptor.Columns("TpDoc").Width = 80
             .TableDescriptor.Columns("TpDoc").HeaderText = "Tipo Doc."
-            .TableDescriptor.Columns("TpDoc").Appearance.AnyRecordFieldCell.HorizontalAlignment = 0
+            .TableDescriptor.Columns("TpDoc").Appearance.AnyRecordFieldCell.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Left
             .TableDescriptor.Columns("TpDoc").Appearance.AnyRecordFieldCell.VerticalAlignment = Syncfusion.Windows.Forms.Grid.GridVerticalAlignment.Middle
             .TableDescriptor.Columns("TpDoc").ReadOnly = True
             .TableDescriptor.Columns("TpDoc").ReadOnly = True
@@ -286,7 +286,7 @@ Public Class FrmImportar
             '''''''''''''''''''''''''''''''''''''''''
             .TableDescriptor.Columns("NoDoc").Width = 100
             .TableDescriptor.Columns("NoDoc").HeaderText = "No Doc."
-            .TableDescriptor.Columns("NoDoc").Appearance.AnyRecordFieldCell.HorizontalAlignment = 0
+            .TableDescriptor.Columns("NoDoc").Appearance.AnyRecordFieldCell.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Left
             .TableDescriptor.Columns("NoDoc").Appearance.AnyRecordFieldCell.VerticalAlignment = Syncfusion.Windows.Forms.Grid.GridVerticalAlignment.Middle
             .TableDescriptor.Columns("NoDoc").ReadOnly = True
             .TableDescriptor.Columns("NoDoc").ReadOnly = True
@@ -296,7 +296,7 @@ Public Class FrmImportar
             '''''''''''''''''''''''''''''''''''''''''
             .TableDescriptor.Columns("Conta").Width = 90
             .TableDescriptor.Columns("Conta").HeaderText = "Conta"
-            .TableDescriptor.Columns("Conta").Appearance.AnyRecordFieldCell.HorizontalAlignment = 0
+            .TableDescriptor.Columns("Conta").Appearance.AnyRecordFieldCell.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Left
             .TableDescriptor.Columns("Conta").Appearance.AnyRecordFieldCell.VerticalAlignment = Syncfusion.Windows.Forms.Grid.GridVerticalAlignment.Middle
             .TableDescriptor.Columns("Conta").Appearance.AnyRecordFieldCell.MaxLength = 19
             .TableDescriptor.Columns("Conta").ReadOnly = True
@@ -306,7 +306,7 @@ Public Class FrmImportar
             '''''''''''''''''''''''''''''''''''''''''
             .TableDescriptor.Columns("ValorDebito").Width = 90
             .TableDescriptor.Columns("ValorDebito").HeaderText = "Valor Débito"
-            .TableDescriptor.Columns("ValorDebito").Appearance.AnyRecordFieldCell.HorizontalAlignment = 1
+            .TableDescriptor.Columns("ValorDebito").Appearance.AnyRecordFieldCell.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Center
             .TableDescriptor.Columns("ValorDebito").Appearance.AnyRecordFieldCell.VerticalAlignment = Syncfusion.Windows.Forms.Grid.GridVerticalAlignment.Middle
             ' The empty third section shows zero amounts as blank cells.
             .TableDescriptor.Columns("ValorDebito").Appearance.AnyRecordFieldCell.Format = "### ### ##0.00;;' '"
@@ -317,7 +317,7 @@ Public Class FrmImportar
             '''''''''''''''''''''''''''''''''''''''''
             .TableDescriptor.Columns("ValorCredito").Width = 90
             .TableDescriptor.Columns("ValorCredito").HeaderText = "Valor Crédito"
-            .TableDescriptor.Columns("ValorCredito").Appearance.AnyRecordFieldCell.HorizontalAlignment = 1
+            .TableDescriptor.Columns("ValorCredito").Appearance.AnyRecordFieldCell.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Center
             .TableDescriptor.Columns("ValorCredito").Appearance.AnyRecordFieldCell.VerticalAlignment = Syncfusion.Windows.Forms.Grid.GridVerticalAlignment.Middle
             .TableDescriptor.Columns("ValorCredito").Appearance.AnyRecordFieldCell.Format = "### ### ##0.00;;' '"
             .TableDescriptor.Columns("ValorCredito").ReadOnly = True
@@ -327,7 +327,7 @@ Public Class FrmImportar
             '''''''''''''''''''''''''''''''''''''''''
             .TableDescriptor.Columns("CCusto").Width = 80
             .TableDescriptor.Columns("CCusto").HeaderText = "CCusto"
-            .TableDescriptor.Columns("CCusto").Appearance.AnyRecordFieldCell.HorizontalAlignment = 0
+            .TableDescriptor.Columns("CCusto").Appearance.AnyRecordFieldCell.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Left
             .TableDescriptor.Columns("CCusto").Appearance.AnyRecordFieldCell.VerticalAlignment = Syncfusion.Windows.Forms.Grid.GridVerticalAlignment.Middle
             .TableDescriptor.Columns("CCusto").Appearance.AnyRecordFieldCell.MaxLength = 19
             .TableDescriptor.Columns("CCusto").ReadOnly = True
@@ -337,7 +337,7 @@ Public Class FrmImportar
             '''''''''''''''''''''''''''''''''''''''''
             .TableDescriptor.Columns("Fluxo").Width = 80
             .TableDescriptor.Columns("Fluxo").HeaderText = "Fluxo Caixa"
-            .TableDescriptor.Columns("Fluxo").Appearance.AnyRecordFieldCell.HorizontalAlignment = 0
+            .TableDescriptor.Columns("Fluxo").Appearance.AnyRecordFieldCell.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Left
             .TableDescriptor.Columns("Fluxo").Appearance.AnyRecordFieldCell.VerticalAlignment = Syncfusion.Windows.Forms.Grid.GridVerticalAlignment.Middle
             .TableDescriptor.Columns("Fluxo").Appearance.AnyRecordFieldCell.MaxLength = 19
             .TableDescriptor.Columns("Fluxo").ReadOnly = True
@@ -347,7 +347,7 @@ Public Class FrmImportar
             '''''''''''''''''''''''''''''''''''''''''
             .TableDescriptor.Columns("Descr").Width = 250
             .TableDescriptor.Columns("Descr").HeaderText = "Descritivo"
-            .TableDescriptor.Columns("Descr").Appearance.AnyRecordFieldCell.HorizontalAlignment = 0
+            .TableDescriptor.Columns("Descr").Appearance.AnyRecordFieldCell.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Left
             .TableDescriptor.Columns("Descr").Appearance.AnyRecordFieldCell.VerticalAlignment = Syncfusion.Windows.Forms.Grid.GridVerticalAlignment.Middle
             .TableDescriptor.Columns("Descr").ReadOnly = True
 
@@ -356,7 +356,7 @@ Public Class FrmImportar
             '''''''''''''''''''''''''''''''''''''''''
             .TableDescriptor.Columns("Msg").Width = 150
             .TableDescriptor.Columns("Msg").HeaderText = "Msg"
-            .TableDescriptor.Columns("Msg").Appearance.AnyRecordFieldCell.HorizontalAlignment = 0
+            .TableDescriptor.Columns("Msg").Appearance.AnyRecordFieldCell.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Left
             .TableDescriptor.Columns("Msg").Appearance.AnyRecordFieldCell.VerticalAlignment = Syncfusion.Windows.Forms.Grid.GridVerticalAlignment.Middle
             .TableDescriptor.Columns("Msg").ReadOnly = True
 
@@ -365,7 +365,7 @@ Public Class FrmImportar
             '''''''''''''''''''''''''''''''''''''''''
             .TableDescriptor.Columns("Erro").Width = 40
             .TableDescriptor.Columns("Erro").HeaderText = "Erro"
-            .TableDescriptor.Columns("Erro").Appearance.AnyRecordFieldCell.HorizontalAlignment = 0
+            .TableDescriptor.Columns("Erro").Appearance.AnyRecordFieldCell.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Left
             .TableDescriptor.Columns("Erro").Appearance.AnyRecordFieldCell.VerticalAlignment = Syncfusion.Windows.Forms.Grid.GridVerticalAlignment.Middle
             .TableDescriptor.VisibleColumns.Remove("Erro")
 
@@ -406,7 +406,7 @@ Public Class FrmImportar
                 End If
                 myLinha("Data") = row(0).ToString
                 If Not IsDBNull(row(2)) Then
-                    If Trim(CType(row(2), String)) > "" Then
+                    If Trim(row(2)) > "" Then
 
                         myLinha("NoDoc") = row(2).ToString
                     Else
@@ -903,9 +903,8 @@ Public Class FrmImportar
         ' March), so each month has its own range.
         If iTipoNumero = 0 Then
 
-            ' CShort requires the journal code in Tb_Diario to be numeric and within Int16, or
-            ' this throws.
-            oDt = oRecPag.LerProximoNDiarAnual(CShort(Tb_Diario.Text))
+            ' The journal code in Tb_Diario must be numeric and within Int16, or this throws.
+            oDt = oRecPag.LerProximoNDiarAnual(Tb_Diario.Text)
             If oDt.Rows.Count > 0 Then
                 If oDt.Rows(0).Item("N") = 0 Then
                     iNum = 1
@@ -916,7 +915,7 @@ Public Class FrmImportar
                 iNum = 1
             End If
         Else
-            oDt = oRecPag.LerProximoNDiarMensal(CShort(Tb_Diario.Text), Month(sData))
+            oDt = oRecPag.LerProximoNDiarMensal(Tb_Diario.Text, Month(sData))
             If oDt.Rows.Count > 0 Then
                 If oDt.Rows(0).Item("N") = 0 Then
                     iNum = Month(sData) * 100000 + 1

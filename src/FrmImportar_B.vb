@@ -338,7 +338,7 @@ Public Class FrmImportar_B
                         End If
 
                         'Iva
-                        rowNova.Item("Iva") = Math.Round(TransformaEmDouble(row.Item(7)) * CDbl(dIva) / 100, 2)
+                        rowNova.Item("Iva") = Math.Round(TransformaEmDouble(row.Item(7)) * dIva / 100, 2)
 
                         ' Tp Doc
                         If Not IsDBNull(row.Item(1)) Then
@@ -374,7 +374,7 @@ Public Class FrmImportar_B
                         If Not IsDBNull(row.Item(3)) Then
                             ' The spreadsheet code is mapped to an internal cost centre through
                             ' the type 3 parameters, and that cost centre must also exist.
-                            myDt = oDados.LerCC_Param(CStr(row.Item(3)), 3)
+                            myDt = oDados.LerCC_Param(row.Item(3), 3)
                             If myDt.Rows.Count > 0 Then
                                 rowNova.Item("CCusto") = myDt.Rows(0).Item("CCusto")
                                 myDt = oRecPag.LerCentroCusto(rowNova.Item("CCusto"))
@@ -426,7 +426,7 @@ Public Class FrmImportar_B
                             ' collects only valid documents. The first occurrence of a repeated
                             ' document passes with Erro 0, and only the later occurrences get Erro
                             ' 2.
-                            myDt = oDados.ValidaMovimento_B(rowNova.Item("TpDoc"), rowNova.Item("NoDoc"), CStr(row.Item(2)))
+                            myDt = oDados.ValidaMovimento_B(rowNova.Item("TpDoc"), rowNova.Item("NoDoc"), row.Item(2))
                             If myDt.Rows.Count > 0 Then
                                 sMsg = sMsg & "Documento já importado"
                                 rowNova.Item("Msg") = sMsg
@@ -523,13 +523,13 @@ Public Class FrmImportar_B
     End Sub
     Public Sub ActGrelha(ByVal bPodeAdicionar As Boolean, ByVal bPodeApagar As Boolean, ByVal bPodeEditar As Boolean)
         With Grid
-            .GridVisualStyles = CType(9, Syncfusion.Windows.Forms.GridVisualStyles)
+            .GridVisualStyles = Syncfusion.Windows.Forms.GridVisualStyles.Office2007Blue
             .EnableAutoSize = True
             .Table.DefaultRecordRowHeight = 20
             .Table.DefaultColumnHeaderRowHeight = 20
-            .AllowedOptimizations = CType(1, Syncfusion.Grouping.EngineOptimizations)
+            .AllowedOptimizations = Syncfusion.Grouping.EngineOptimizations.DisableCounters
             .TableOptions.ListBoxSelectionMode = System.Windows.Forms.SelectionMode.One
-            .TableOptions.ListBoxSelectionColorOptions = CType(1, Syncfusion.Windows.Forms.Grid.Grouping.GridListBoxSelectionColorOptions)
+            .TableOptions.ListBoxSelectionColorOptions = Syncfusion.Windows.Forms.Grid.Grouping.GridListBoxSelectionColorOptions.OfficeColors
             .TableDescriptor.AllowEdit = bPodeEditar
             .TableDescriptor.AllowNew = bPodeAdicionar
             .TableDescriptor.AllowRemove = bPodeApagar
@@ -580,7 +580,7 @@ Public Class FrmImportar_B
             .TableDescriptor.Columns("Data").Appearance.AnyRecordFieldCell.Format = "dd-MM-yyyy"
             .TableDescriptor.Columns("Data").Appearance.AnyRecordFieldCell.HorizontalAlignment = GridHorizontalAlignment.Left
             .TableDescriptor.Columns("Data").Appearance.AnyRecordFieldCell.VerticalAlignment = GridVerticalAlignment.Middle
-            .TableDescriptor.Columns("Data").Appearance.AnyRecordFieldCell.ShowButtons = False
+            .TableDescriptor.Columns("Data").Appearance.AnyRecordFieldCell.ShowButtons = GridShowButtons.Hide
             .TableDescriptor.Columns("Data").ReadOnly = True
 
             .TableDescriptor.Columns("TpDoc").Width = 80

@@ -69,13 +69,13 @@ Public Class FrmParametros_B
 
     Sub ActGrelha(ByVal bPodeAdicionar As Boolean, ByVal bPodeApagar As Boolean, ByVal bPodeEditar As Boolean)
         With Grid
-            .GridVisualStyles = CType(9, Syncfusion.Windows.Forms.GridVisualStyles)
+            .GridVisualStyles = Syncfusion.Windows.Forms.GridVisualStyles.Office2007Blue
             .EnableAutoSize = True
             .Table.DefaultRecordRowHeight = 20
             .Table.DefaultColumnHeaderRowHeight = 20
             .AllowedOptimizations = Syncfusion.Grouping.EngineOptimizations.DisableCounters
             .TableOptions.ListBoxSelectionMode = SelectionMode.One
-            .TableOptions.ListBoxSelectionColorOptions = CType(1, Syncfusion.Windows.Forms.Grid.Grouping.GridListBoxSelectionColorOptions)
+            .TableOptions.ListBoxSelectionColorOptions = Syncfusion.Windows.Forms.Grid.Grouping.GridListBoxSelectionColorOptions.OfficeColors
             .TableDescriptor.AllowEdit = bPodeEditar
             .TableDescriptor.AllowNew = bPodeAdicionar
             .TableDescriptor.AllowRemove = bPodeApagar
