@@ -286,7 +286,6 @@ Public Class Cl_Dados
     End Function
 
     Public Function GravaemTransacao(ByVal sqlLista As List(Of String)) As Boolean
-        Dim sSql As String = String.Empty
         Dim bRet As Boolean = False
 
         Dim daFac As New Geral.AcessoDados

@@ -6,7 +6,6 @@ Public Class cl_Listas
     Public Function Diarios() As String
         Dim oRecPag As New Cl_RecPag
         Dim dt As New DataTable
-        Dim sAux As String = String.Empty
         Dim sDiario As String = String.Empty
         Dim oclLista As Syncfusion.Grouping.Record
         Dim oLista As New Geral.Lista
@@ -35,7 +34,6 @@ Public Class cl_Listas
     Public Function Documentos() As String
         Dim oRecPag As New Cl_RecPag
         Dim dt As New DataTable
-        Dim sAux As String = String.Empty
         Dim sDiario As String = String.Empty
         Dim oclLista As Syncfusion.Grouping.Record
         Dim oLista As New Geral.Lista
@@ -63,7 +61,6 @@ Public Class cl_Listas
     Public Function Contas() As String
         Dim oRecPag As New Cl_RecPag
         Dim dt As New DataTable
-        Dim sAux As String = String.Empty
         Dim sDiario As String = String.Empty
         Dim oclLista As Syncfusion.Grouping.Record
         Dim oLista As New Geral.Lista

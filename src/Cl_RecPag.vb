@@ -161,7 +161,6 @@ Public Class Cl_RecPag
     End Function
     Public Function GravaMovimento(ByVal dtIn As DataTable) As Boolean
         Dim sSql As String = String.Empty
-        Dim sResultado As Boolean = False
         Dim sSqls As New List(Of String)
 
         For Each r As DataRow In dtIn.Rows
@@ -293,7 +292,6 @@ Public Class Cl_RecPag
     ''' </summary>
     Public Function GravaCab(ByVal dtIn As DataTable) As Boolean
         Dim sSql As String = String.Empty
-        Dim sResultado As Boolean = False
         Dim sSqls As New List(Of String)
 
         For Each r As DataRow In dtIn.Rows
@@ -388,7 +386,6 @@ Public Class Cl_RecPag
     ''' </summary>
     Public Function GravaAc(ByVal dtIn As DataTable, ByVal sConta As String) As Boolean
         Dim sSql As String = String.Empty
-        Dim sResultado As Boolean = False
         sSql = "SELECT * "
         sSql += "From Conta"
         sSql += " WHERE (CConta = N'" & TextoSql(sConta) & "' and Cntb='G')"
@@ -494,7 +491,6 @@ Public Class Cl_RecPag
     ''' </summary>
     Public Function GravaMovimentoCC(ByVal dtIn As DataTable) As Boolean
         Dim sSql As String = String.Empty
-        Dim sResultado As Boolean = False
         Dim sSqls As New List(Of String)
 
         For Each r As DataRow In dtIn.Rows
@@ -553,7 +549,6 @@ Public Class Cl_RecPag
     ''' </summary>
     Public Function GravaContaCC(ByVal dtIn As DataTable, ByVal sC As String, sCC As String) As Boolean
         Dim sSql As String = String.Empty
-        Dim sResultado As Boolean = False
         sSql = "SELECT * "
         sSql += "From LnCen"
         sSql += " WHERE (Cntb = 'G' and TCeCu=1 and CCeCu='" & TextoSql(sCC) & "' and CConta='" & TextoSql(sC) & "')"
@@ -577,7 +572,6 @@ Public Class Cl_RecPag
     ''' </summary>
     Public Function GravaAcCCusto(ByVal dtIn As DataTable, ByVal sCC As String) As Boolean
         Dim sSql As String = String.Empty
-        Dim sResultado As Boolean = False
         sSql = "SELECT * "
         sSql += "From CenCu"
         sSql += " WHERE (Cntb = 'G' and TCeCu=1 and CCeCu='" & TextoSql(sCC) & "' )"
@@ -607,7 +601,6 @@ Public Class Cl_RecPag
     ''' </summary>
     Public Function GravaMovimentoFluxo(ByVal dtIn As DataTable) As Boolean
         Dim sSql As String = String.Empty
-        Dim sResultado As Boolean = False
         Dim sSqls As New List(Of String)
 
         For Each r As DataRow In dtIn.Rows
@@ -650,7 +643,6 @@ Public Class Cl_RecPag
     ''' </summary>
     Public Function GravaAcFluxo(ByVal dtIn As DataTable, ByVal sFlu As String) As Boolean
         Dim sSql As String = String.Empty
-        Dim sResultado As Boolean = False
         sSql = "SELECT * "
         sSql += "From Caixa"
         sSql += " WHERE  CCaixa='" & TextoSql(sFlu) & "' "

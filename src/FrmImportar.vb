@@ -13,7 +13,6 @@ Public Class FrmImportar
     Private oRecPag As New Cl_RecPag
     Private myErros As DataTable
     Private sTipoLan As String
-    Private IgnoraKeydows As Boolean = False
     Private iTipoNumero As Int16
     Private Sub FrmImportar_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Top = My.Computer.Screen.WorkingArea.Height \ 2 - Height \ 2
@@ -70,9 +69,6 @@ Public Class FrmImportar
         e.Cancel = False
     End Sub
     Public Sub EscolheFolder()
-
-        Dim dr As DialogResult
-        Dim myDir As String
 
         Dim myPath As String
 
@@ -607,7 +603,6 @@ Public Class FrmImportar
         Return (bCampoBom)
     End Function
     Private Sub BtGerar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtGerar.Click
-        Dim bz As Boolean = True
         Dim oDt As DataTable
         Dim sErros As String = String.Empty
 
@@ -629,24 +624,19 @@ Public Class FrmImportar
             sErros &= dr("ID") & " - " & dr("Obs") & vbCrLf
         Next
         If sErros > "" Then MsgBox(sErros, vbCritical + vbOKOnly, "Importar CTB CALVITOR")
-        If bz Then
-            ' After posting, the form is cleared, so the grid and file have to be loaded again for
-            ' a new import.
-            btCancGerar_Click(sender, e)
-        End If
+        ' After posting, the form is cleared, so the grid and file have to be loaded again for a
+        ' new import.
+        btCancGerar_Click(sender, e)
     End Sub
     Public Sub Processar()
         Dim iY As Int64
         Dim iReg As Int64
         Dim Rec As Syncfusion.Grouping.Record
-        Dim sNomeAnt As String = String.Empty
-        Dim bTemLin As Boolean = False
         Dim oDt As DataTable
         Dim NoReg As Int64
         Dim sDescr As String = String.Empty
         Dim sNoDoc As String = String.Empty
         Dim sNoDoc1 As String
-        Dim bCriouLinhas As Boolean = False
         Dim iNoLin As Int64
         Dim sConta(0) As String
         Dim dVDebito(0) As Decimal
@@ -670,13 +660,10 @@ Public Class FrmImportar
             NoReg = 0
         End If
 
-        bTemLin = False
         ' This marker means no document has been read yet. It makes the first record start a group
         ' without a balance check on an empty previous one. It must not equal a real NoDoc.
         sNoDoc1 = "&&$$88"
         For iY = 0 To iReg
-            sNomeAnt = ""
-
             Rec = Grid.Table.Records(iY)
 
             ' Rows are grouped by NoDoc in grid order, and a group ends when NoDoc changes. Rows

@@ -10,7 +10,6 @@ Public Class FrmImportar_B
     Dim oRecPag As New Cl_RecPag
     Dim myErros As DataTable
     Dim sTipoLan As String
-    Dim IgnoraKeydows As Boolean = False
     Dim iTipoNumero As Short
     Dim oDados As New Cl_Dados
     Dim dIva As Decimal = 23
@@ -211,10 +210,8 @@ Public Class FrmImportar_B
     Public Sub PreencheExcel()
         Dim bData As Boolean
         Dim sMsg As String = String.Empty
-        Dim j As Short
         Dim sTp As String
         Dim myDt As DataTable
-        Dim ii As Short
 
         Dim sSiglaFT As String
         Dim sSiglaAV As String
@@ -317,8 +314,7 @@ Public Class FrmImportar_B
                             If IsNumeric(row.Item(7)) Then
                                 ' VerificaNumero trims the text and turns commas into dots. It
                                 ' allows a minus sign because bSinal is True.
-                                Dim myCheck As Object = VerificaNumero(row.Item(7), True)
-                                If myCheck = False Then
+                                If VerificaNumero(row.Item(7), True) = False Then
                                     bErros = True
                                     sMsg = sMsg & "Valor ;"
                                     rowNova.Item("Valor") = 0
@@ -496,7 +492,7 @@ Public Class FrmImportar_B
     ''' slashes. A time part fails on the space and ":". An empty string fails.
     ''' </summary>
     Public Sub TestaCampoData(ByRef sTp As String, ByRef bCampoCerto As Boolean)
-        Dim iPos, iTraco, i, iBarra As Short
+        Dim iPos, iTraco, iBarra As Short
         If sTp = "" Then
             bCampoCerto = False
             Exit Sub
@@ -670,8 +666,6 @@ Public Class FrmImportar_B
     End Sub
 
     Private Sub BtGerar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtGerar.Click
-        Dim TemErros As Boolean = True
-
         Dim dtTNum As DataTable = oRecPag.LerTipoNumero
 
         If dtTNum.Rows.Count > 0 Then
@@ -685,10 +679,8 @@ Public Class FrmImportar_B
 
         Processar()
 
-        ' TemErros is never changed, so the form is always cleared after posting.
-        If TemErros = True Then
-            btCancGerar_Click(sender, e)
-        End If
+        ' The form is always cleared after posting.
+        btCancGerar_Click(sender, e)
 
     End Sub
     Public Sub Processar()
@@ -696,22 +688,14 @@ Public Class FrmImportar_B
         Dim ii As Long
         Dim loopReg As Long
         Dim myRow As Syncfusion.Grouping.Record
-        Dim sMsg As String = String.Empty
-        Dim bProcessado As Boolean = False
         Dim dtCDafault As DataTable
         Dim iUltReg As Long
         Dim sDescr As String = String.Empty
-        Dim sTmpDoc As String = String.Empty
-        Dim sTpLan As String
-        Dim sDiarFecho As String
-        Dim lNoLanTMP As Long
-        Dim bInsereRec As Boolean = False
         Dim sC(4) As String
         Dim dVd(4) As Decimal
         Dim dVc(4) As Decimal
         Dim sCCusto(4) As String
         Dim dValor As Decimal
-        Dim iz As Decimal
         Dim sTpDocCALVITOR As String = ""
         Dim sDataCALVITOR As String = ""
         Dim sNoDocCALVITOR As String = ""
@@ -724,9 +708,6 @@ Public Class FrmImportar_B
         Else
             iUltReg = 0
         End If
-
-        bInsereRec = False
-        sTmpDoc = "&&$$88"
 
         For loopReg = 0 To ii
             myRow = Grid.Table.Records(loopReg)
@@ -806,7 +787,6 @@ Public Class FrmImportar_B
     Public Sub GravaMovimentoGeral(ByVal sC As String, ByVal sCC As String, ByVal dVd As Decimal, ByVal dVc As Decimal, ByVal sData As String, ByVal sTpDoc As String, ByVal sNoDoc As String, ByVal NoReg As Long, ByVal iz As Long)
         Dim dtMov As DataTable
         Dim rwMov As DataRow
-        Dim myDc As String ''Indica Natureza (C ou D)
         Dim sMes As String ''Indica sigla (Deb ou Cre)
         Dim dValor As Decimal
 
