@@ -34,7 +34,7 @@ Public Class cl_Listas
     Public Function Documentos() As String
         Dim oRecPag As New Cl_RecPag
         Dim dt As New DataTable
-        Dim sDiario As String = String.Empty
+        Dim sDocumento As String = String.Empty
         Dim oclLista As Syncfusion.Grouping.Record
         Dim oLista As New Geral.Lista
         Try
@@ -46,13 +46,13 @@ Public Class cl_Listas
             oLista.Grelha.TableDescriptor.Columns(0).Width = 150
             oLista.Grelha.TableDescriptor.Columns(1).Width = 450
             oclLista = oLista.Lista_Mostra()
-            sDiario = oclLista.GetValue("Código").ToString()
+            sDocumento = oclLista.GetValue("Código").ToString()
         Catch ex As Exception
-            sDiario = ""
+            sDocumento = ""
         End Try
         oLista = Nothing
         oRecPag = Nothing
-        Return sDiario
+        Return sDocumento
     End Function
 
     ''' <summary>
@@ -61,7 +61,7 @@ Public Class cl_Listas
     Public Function Contas() As String
         Dim oRecPag As New Cl_RecPag
         Dim dt As New DataTable
-        Dim sDiario As String = String.Empty
+        Dim sConta As String = String.Empty
         Dim oclLista As Syncfusion.Grouping.Record
         Dim oLista As New Geral.Lista
         Try
@@ -72,14 +72,14 @@ Public Class cl_Listas
             oLista.Grelha.TableDescriptor.Columns(0).Width = 150
             oLista.Grelha.TableDescriptor.Columns(1).Width = 450
             oclLista = oLista.Lista_Mostra()
-            sDiario = oclLista.GetValue("Código").ToString()
+            sConta = oclLista.GetValue("Código").ToString()
 
         Catch ex As Exception
-            sDiario = ""
+            sConta = ""
         End Try
 
         oLista = Nothing
         oRecPag = Nothing
-        Return sDiario
+        Return sConta
     End Function
 End Class

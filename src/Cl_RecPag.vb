@@ -628,17 +628,17 @@ Public Class Cl_RecPag
         GravaMovimentoFluxo = DaAd.ExecutaSqlEmTransacao(sSqls)
         DaAd = Nothing
     End Function
-    Public Function LerAccFluxo(ByVal sFlu As String) As DataTable
+    Public Function LerAcFluxo(ByVal sFlu As String) As DataTable
         Dim sSql As String = String.Empty
         sSql = "SELECT * "
         sSql += " From Caixa"
         sSql += " WHERE (CCaixa = '" & TextoSql(sFlu) & "')"
         Dim daAd As New AcessoDados With {.ConectionString = Variaveis.mySession.ConnectionString.ToString()}
-        LerAccFluxo = daAd.DataTable_Get(sSql)
+        LerAcFluxo = daAd.DataTable_Get(sSql)
         daAd = Nothing
     End Function
     ''' <summary>
-    ''' The SELECT repeats LerAccFluxo's filter so DataTable_Set addresses the same Caixa rows that
+    ''' The SELECT repeats LerAcFluxo's filter so DataTable_Set addresses the same Caixa rows that
     ''' dtIn was read from.
     ''' </summary>
     Public Function GravaAcFluxo(ByVal dtIn As DataTable, ByVal sFlu As String) As Boolean

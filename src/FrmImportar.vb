@@ -544,22 +544,22 @@ Public Class FrmImportar
             MsgBox("Existem anomalias na importação!", vbCritical + vbOKOnly, "Importar CTB CALVITOR")
         End If
     End Sub
-    Public Sub TestaCampoData(ByRef sTp As String, ByRef bCampoCerto As Boolean)
+    Public Sub TestaCampoData(ByRef sData As String, ByRef bCampoCerto As Boolean)
         Dim iX As Short
         Dim iMenos As Short
-        Dim iIgual As Short
-        If sTp = "" Then
+        Dim iBarra As Short
+        If sData = "" Then
             bCampoCerto = False
         Else
-            For iX = 1 To Len(sTp)
+            For iX = 1 To Len(sData)
                 ' Only digits, "-" and "/" are allowed; any other character, including a space or
                 ' a dot, marks the date as wrong.
-                If Asc(Mid(sTp, iX, 1)) >= 48 And Asc(Mid(sTp, iX, 1)) <= 57 Or Asc(Mid(sTp, iX, 1)) = 45 Or Asc(Mid(sTp, iX, 1)) = 47 Then
-                    If Mid(sTp, iX, 1) = "-" Then
+                If Asc(Mid(sData, iX, 1)) >= 48 And Asc(Mid(sData, iX, 1)) <= 57 Or Asc(Mid(sData, iX, 1)) = 45 Or Asc(Mid(sData, iX, 1)) = 47 Then
+                    If Mid(sData, iX, 1) = "-" Then
                         iMenos += 1
                     End If
-                    If Mid(sTp, iX, 1) = "/" Then
-                        iIgual += 1
+                    If Mid(sData, iX, 1) = "/" Then
+                        iBarra += 1
                     End If
                 Else
                     bCampoCerto = False
@@ -568,7 +568,7 @@ Public Class FrmImportar
             Next
             ' Exactly two "-" or exactly two "/" are needed. One of each fails, and IsDate must
             ' still accept the value afterwards.
-            If iMenos = 2 Or iIgual = 2 Then
+            If iMenos = 2 Or iBarra = 2 Then
                 bCampoCerto = True
             Else
                 bCampoCerto = False
@@ -780,9 +780,9 @@ Public Class FrmImportar
     End Sub
     Public Sub GravaMovimentoGeral(ByVal sC As String, ByVal sCC As String, ByVal sF As String, ByVal dVd As Decimal, ByVal dVc As Decimal, ByVal sData As String, ByVal sTpDoc As String, ByVal sNoDoc As String, ByVal NoReg As Int64, ByVal iz As Int64)
         Dim oDt As DataTable
-        Dim mT As String
-        Dim mCap As String
-        Dim mVal As Decimal
+        Dim sMovimento As String
+        Dim sCampoConta As String
+        Dim dValor As Decimal
 
 
         oDt = oRecPag.LerMovimento(-1)
@@ -807,14 +807,14 @@ Public Class FrmImportar
             dr("D_C") = "D"
             dr("ValM") = dVd
             dr("Val") = dVd
-            mT = "Deb"
-            mVal = dVd
+            sMovimento = "Deb"
+            dValor = dVd
         Else
             dr("D_C") = "C"
             dr("ValM") = dVc
             dr("Val") = dVc
-            mT = "Cre"
-            mVal = dVc
+            sMovimento = "Cre"
+            dValor = dVc
         End If
         dr("Moe") = "e"
         If sCC > "" Then
@@ -870,11 +870,11 @@ Public Class FrmImportar
         ' The accumulator column is the side prefix followed by the month number. For example, a
         ' March debit adds its amount to column Deb3. The account total is changed only when an
         ' accumulator row for the account exists.
-        mCap = mT & Month(sData)
+        sCampoConta = sMovimento & Month(sData)
         oDt = oRecPag.LerAcConta(sC)
         If oDt.Rows.Count > 0 Then
 
-            oDt.Rows(0).Item(mCap) = TransformaEmDouble(oDt.Rows(0).Item(mCap)) + mVal
+            oDt.Rows(0).Item(sCampoConta) = TransformaEmDouble(oDt.Rows(0).Item(sCampoConta)) + dValor
             oDt.Rows(0).Item("DBTS") = Now
             oRecPag.GravaAc(oDt, sC)
         End If
@@ -1080,7 +1080,7 @@ Public Class FrmImportar
             dVal = dVc
             sT = "Sai"
         End If
-        oDt = oRecPag.LerAccFluxo(sFlu)
+        oDt = oRecPag.LerAcFluxo(sFlu)
         ' If the flow code itself has no accumulator row, neither it nor any parent is updated.
         If oDt.Rows.Count > 0 Then
             sC1 = sT & Month(sData)
@@ -1091,7 +1091,7 @@ Public Class FrmImportar
             ' empty parent or at a code with no accumulator row, so the parent chain must end for
             ' the loop to stop.
             While sMae > ""
-                oDt = oRecPag.LerAccFluxo(sMae)
+                oDt = oRecPag.LerAcFluxo(sMae)
                 If oDt.Rows.Count > 0 Then
                     oDt.Rows(0).Item(sC1) = TransformaEmDouble(oDt.Rows(0).Item(sC1)) + dVal
                     oRecPag.GravaAcFluxo(oDt, sMae)

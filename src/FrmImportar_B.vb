@@ -91,14 +91,14 @@ Public Class FrmImportar_B
     End Sub
     Public Sub EscolheFolder()
 
-        Dim myFolder As String = OpenFile_Excel()
+        Dim myPath As String = OpenFile_Excel()
         Try
             ' A cancelled dialog returns Nothing, which VB treats as equal to "", so cancelling
             ' does nothing.
-            If myFolder <> "" Then
+            If myPath <> "" Then
                 'Pode existir
-                Tb_Folder.Text = myFolder
-                AbrirExcel(myFolder)
+                Tb_Folder.Text = myPath
+                AbrirExcel(myPath)
                 If dtExcel.Rows.Count > 0 Then
                     CarregaGrelha()
                 Else
@@ -219,8 +219,8 @@ Public Class FrmImportar_B
         Dim sContasFT(4) As String
         Dim sContasAV(4) As String
 
-        Dim sContaFT As String
-        Dim sContaAV As String
+        Dim sTpDocFT As String
+        Dim sTpDocAV As String
         Dim sContaLan As String
         Dim bErros As Boolean
         Dim aDoc(0) As String
@@ -235,7 +235,7 @@ Public Class FrmImportar_B
             sContasFT(2) = myDt.Rows(0).Item("ContaCompras")
             sContasFT(3) = myDt.Rows(0).Item("IvaLiq")
             sContasFT(4) = myDt.Rows(0).Item("IvaDed")
-            sContaFT = myDt.Rows(0).Item("TpDoc")
+            sTpDocFT = myDt.Rows(0).Item("TpDoc")
 
             myDt = oDados.GetParametros(2)
             If myDt.Rows.Count = 0 Then
@@ -247,7 +247,7 @@ Public Class FrmImportar_B
                 sContasAV(2) = myDt.Rows(0).Item("ContaCompras")
                 sContasAV(3) = myDt.Rows(0).Item("IvaLiq")
                 sContasAV(4) = myDt.Rows(0).Item("IvaDed")
-                sContaAV = myDt.Rows(0).Item("TpDoc")
+                sTpDocAV = myDt.Rows(0).Item("TpDoc")
 
                 ' bGerar starts as True for each file. A single row with field errors clears it.
                 bTemErros = False
@@ -339,10 +339,10 @@ Public Class FrmImportar_B
                         ' Tp Doc
                         If Not IsDBNull(row.Item(1)) Then
                             If UCase(row.Item(1)) = "FA" Then
-                                sTp = sContaFT
+                                sTp = sTpDocFT
                                 rowNova.Item("Sigla") = row.Item(1)
                             ElseIf UCase(row.Item(1)) = "AV" Then
-                                sTp = sContaAV
+                                sTp = sTpDocAV
                                 rowNova.Item("Sigla") = row.Item(1)
                                 ' Column 9 holds the invoice that a credit note refers to, and it
                                 ' is used only in the description.
@@ -491,18 +491,18 @@ Public Class FrmImportar_B
     ''' The text passes only if it has digits, "-" and "/" and exactly two dashes or exactly two
     ''' slashes. A time part fails on the space and ":". An empty string fails.
     ''' </summary>
-    Public Sub TestaCampoData(ByRef sTp As String, ByRef bCampoCerto As Boolean)
+    Public Sub TestaCampoData(ByRef sData As String, ByRef bCampoCerto As Boolean)
         Dim iPos, iTraco, iBarra As Short
-        If sTp = "" Then
+        If sData = "" Then
             bCampoCerto = False
             Exit Sub
         End If
-        For iPos = 1 To Len(sTp)
-            If ((Asc(Mid(sTp, iPos, 1)) >= 48 And Asc(Mid(sTp, iPos, 1)) <= 57) Or Asc(Mid(sTp, iPos, 1)) = 45 Or Asc(Mid(sTp, iPos, 1)) = 47) Then
-                If Mid(sTp, iPos, 1) = "-" Then
+        For iPos = 1 To Len(sData)
+            If ((Asc(Mid(sData, iPos, 1)) >= 48 And Asc(Mid(sData, iPos, 1)) <= 57) Or Asc(Mid(sData, iPos, 1)) = 45 Or Asc(Mid(sData, iPos, 1)) = 47) Then
+                If Mid(sData, iPos, 1) = "-" Then
                     iTraco = iTraco + 1
                 End If
-                If Mid(sTp, iPos, 1) = "/" Then
+                If Mid(sData, iPos, 1) = "/" Then
                     iBarra = iBarra + 1
                 End If
             Else
@@ -688,7 +688,7 @@ Public Class FrmImportar_B
         Dim ii As Long
         Dim loopReg As Long
         Dim myRow As Syncfusion.Grouping.Record
-        Dim dtCDafault As DataTable
+        Dim dtUltReg As DataTable
         Dim iUltReg As Long
         Dim sDescr As String = String.Empty
         Dim sC(4) As String
@@ -702,9 +702,9 @@ Public Class FrmImportar_B
 
 
         ii = Grid.Table.Records.Count - 1
-        dtCDafault = oRecPag.LerProximoNReg
-        If dtCDafault.Rows.Count > 0 Then
-            iUltReg = dtCDafault.Rows(0).Item("N")
+        dtUltReg = oRecPag.LerProximoNReg
+        If dtUltReg.Rows.Count > 0 Then
+            iUltReg = dtUltReg.Rows(0).Item("N")
         Else
             iUltReg = 0
         End If
@@ -787,7 +787,7 @@ Public Class FrmImportar_B
     Public Sub GravaMovimentoGeral(ByVal sC As String, ByVal sCC As String, ByVal dVd As Decimal, ByVal dVc As Decimal, ByVal sData As String, ByVal sTpDoc As String, ByVal sNoDoc As String, ByVal NoReg As Long, ByVal iz As Long)
         Dim dtMov As DataTable
         Dim rwMov As DataRow
-        Dim sMes As String ''Indica sigla (Deb ou Cre)
+        Dim sMovimento As String ''Indica sigla (Deb ou Cre)
         Dim dValor As Decimal
 
         dtMov = oRecPag.LerMovimento(-1)
@@ -813,14 +813,14 @@ Public Class FrmImportar_B
             rwMov.Item("ValM") = dVd
             rwMov.Item("Val") = dVd
 
-            sMes = "Deb"
+            sMovimento = "Deb"
             dValor = dVd
         Else
             rwMov.Item("D_C") = "C"
             rwMov.Item("ValM") = dVc
             rwMov.Item("Val") = dVc
 
-            sMes = "Cre"
+            sMovimento = "Cre"
             dValor = dVc
         End If
 
@@ -881,7 +881,7 @@ Public Class FrmImportar_B
         Dim sCampoConta As String
         ' The monthly totals field name is built from the side and the month, so a March debit
         ' adds to "Deb3".
-        sCampoConta = sMes & Month(sData)
+        sCampoConta = sMovimento & Month(sData)
 
         dtMov = oRecPag.LerAcConta(sC)
         ' If the account has no totals row, nothing is created and the account's monthly totals
