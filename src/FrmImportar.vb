@@ -275,7 +275,6 @@ Public Class FrmImportar
             .TableDescriptor.Columns("TpDoc").Appearance.AnyRecordFieldCell.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Left
             .TableDescriptor.Columns("TpDoc").Appearance.AnyRecordFieldCell.VerticalAlignment = Syncfusion.Windows.Forms.Grid.GridVerticalAlignment.Middle
             .TableDescriptor.Columns("TpDoc").ReadOnly = True
-            .TableDescriptor.Columns("TpDoc").ReadOnly = True
 
             '''''''''''''''''''''''''''''''''''''''''
             '' No Doc
@@ -284,7 +283,6 @@ Public Class FrmImportar
             .TableDescriptor.Columns("NoDoc").HeaderText = "No Doc."
             .TableDescriptor.Columns("NoDoc").Appearance.AnyRecordFieldCell.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Left
             .TableDescriptor.Columns("NoDoc").Appearance.AnyRecordFieldCell.VerticalAlignment = Syncfusion.Windows.Forms.Grid.GridVerticalAlignment.Middle
-            .TableDescriptor.Columns("NoDoc").ReadOnly = True
             .TableDescriptor.Columns("NoDoc").ReadOnly = True
 
             '''''''''''''''''''''''''''''''''''''''''
