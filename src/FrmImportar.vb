@@ -50,10 +50,7 @@ Public Class FrmImportar
             MsgBox("Confira os campos de input!", vbCritical + vbOKOnly, "Importar CTB CALVITOR")
             Exit Sub
         End If
-        Dim eDiario As New System.ComponentModel.CancelEventArgs
-        bValidar = True
-        Tb_Diario_Validating(sender, eDiario)
-        If eDiario.Cancel Then Exit Sub
+        If Not DiarioValido(sender) Then Exit Sub
         EscolheFolder()
     End Sub
     Private Sub Bt_sair_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Bt_sair.Click
@@ -189,6 +186,16 @@ Public Class FrmImportar
         ' again.
         bValidar = False
     End Sub
+    ''' <summary>
+    ''' Runs the journal check as leaving the field with Enter does; False when the journal is
+    ''' refused, after its message.
+    ''' </summary>
+    Private Function DiarioValido(ByVal sender As System.Object) As Boolean
+        Dim eDiario As New System.ComponentModel.CancelEventArgs
+        bValidar = True
+        Tb_Diario_Validating(sender, eDiario)
+        Return Not eDiario.Cancel
+    End Function
     Public Sub CarregaGrelha()
         Grid.Visible = True
         CriaExcel()
@@ -604,10 +611,7 @@ Public Class FrmImportar
         Dim oDt As DataTable
         Dim sErros As String = String.Empty
 
-        Dim eDiario As New System.ComponentModel.CancelEventArgs
-        bValidar = True
-        Tb_Diario_Validating(sender, eDiario)
-        If eDiario.Cancel Then Exit Sub
+        If Not DiarioValido(sender) Then Exit Sub
         ' The numbering mode is read before posting because GravaDiarioAcumulado relies on
         ' iTipoNumero.
         oDt = oRecPag.LerTipoNumero
